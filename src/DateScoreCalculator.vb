@@ -1,0 +1,7 @@
+''' <summary>
+''' Fixes the base's type argument to String and adds nothing.
+''' </summary>
+Public Class DateScoreCalculator
+    Inherits DateScoreCalculatorBase(Of String)
+
+End Class
