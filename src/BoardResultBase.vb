@@ -144,6 +144,12 @@ Public Class BoardResultBase(Of TContestant)
         End Get
     End Property
 
+    Public Overrides ReadOnly Property HasResult As Boolean Implements IBoardResult(Of TContestant).HasResult
+        Get
+            Return MyBase.HasResult
+        End Get
+    End Property
+
 
 
     ''' <summary>

@@ -31,9 +31,9 @@ Public Class ButlerCalculatorBase(Of TContestant, TBoardResult As BoardResultBas
     MyBase.New(settings, digitsBehindComma)
   End Sub
 
-  Public Overrides ReadOnly Property ScoreMethod As Interfaces.SingleScoreMethod
+  Public Overrides ReadOnly Property ScoreMethod As Global.Interfaces.SingleScoreMethod
     Get
-      Return Interfaces.SingleScoreMethod.ButlerImp
+      Return Global.Interfaces.SingleScoreMethod.ButlerImp
     End Get
   End Property
 
@@ -73,7 +73,7 @@ Public Class ButlerCalculatorBase(Of TContestant, TBoardResult As BoardResultBas
     ' the datum.
     Dim maxIMPCount = BoardResults.Count - 1
     For Each result As TBoardResult In BoardResults.Values
-      result.SetScoreMethod(Interfaces.SingleScoreMethod.ButlerImp)
+      result.SetScoreMethod(Global.Interfaces.SingleScoreMethod.ButlerImp)
       result.CalculatedImps = 0
 
       result.NumberOfComparableResults = maxIMPCount

@@ -9,9 +9,9 @@ Public Class CrossIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultB
     Me.DivideByNumberOfPlays = divideByNumberOfPlays
   End Sub
 
-  Public Overrides ReadOnly Property ScoreMethod As Interfaces.SingleScoreMethod
+  Public Overrides ReadOnly Property ScoreMethod As Global.Interfaces.SingleScoreMethod
     Get
-      Return Interfaces.SingleScoreMethod.CrossImp()
+      Return Global.Interfaces.SingleScoreMethod.CrossImp()
     End Get
   End Property
 
@@ -66,7 +66,7 @@ Public Class CrossIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultB
 
     For Each result In BoardResults.Values
       result.NumberOfComparableResults = numberOfResults
-      result.SetScoreMethod(Interfaces.SingleScoreMethod.CrossImp())
+      result.SetScoreMethod(Global.Interfaces.SingleScoreMethod.CrossImp())
 
       result.CalculatedImps = 0
       Dim totalImps As Decimal = 0

@@ -122,7 +122,7 @@ Public Class DateScoreCalculatorBase(Of TContestant)
   ''' </summary>
   ''' <value>The type of rounding.</value>
   ''' <returns>The rounding type.</returns>
-  Public Property Rounding As DateScoreRounding
+  Public Property Rounding As DateScoreRounding Implements IDateScore(Of TContestant).Rounding
 
   ''' <summary>
   ''' Gets or sets using the median (True) for score otherwise the weight factors are used for the score calculating.

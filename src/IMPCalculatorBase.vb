@@ -165,4 +165,6 @@ Public MustInherit Class IMPCalculatorBase(Of TContestant, TBoardResult As IBoar
         Me.BoardResults = New BoardResultCollectionBase(Of TContestant, TBoardResult, TMatchScore)
     End Sub
     Public Property ExpectedScores As Integer
+    Public MustOverride ReadOnly Property ScoreMethod As Global.Interfaces.SingleScoreMethod
+    Public MustOverride Property DateScoreCalculator As IDateScore(Of TContestant)
 End Class

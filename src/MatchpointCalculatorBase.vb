@@ -9,7 +9,7 @@ Imports Interfaces
 
 Partial Public MustInherit Class MatchpointCalculatorBase(Of TContestant, TBoardResult As IBoardResult(Of TContestant), TMatchScore As {New, IBoardMatchScore(Of TContestant)})
     Inherits CalculatorBase(Of TContestant, TBoardResult, TMatchScore)
-    Implements IMatchScoreCalculation(Of TContestant, TBoardResult, TMatchScore)
+    Implements IMatchScoreCalculation(Of TContestant, TBoardResult, TMatchScore), ICalculation(Of TContestant, TBoardResult, TMatchScore)
 
 #Region "Constants"
 

@@ -9,6 +9,11 @@ Namespace CalculationGroupResults
     ''' <remarks></remarks>
     Public Interface IMatchScore(Of TParticipant As {IRankable(Of Decimal), IEquatable(Of TParticipant)})
 
+        Property MatchScore As Decimal?
+        Property SpecialScore As BoardResultStatus
+        Property Scoremethod As Global.Interfaces.SingleScoreMethod
+        Property Participant As TParticipant
+
         ''' <summary>
         ''' The <see cref="BoardResultStatus"/> not equal to 'normal' represent an automatic achieved Matchpointscore.
         ''' 

@@ -77,6 +77,46 @@ Namespace Interfaces
         Bye
     End Enum
 
+    ''' <summary>
+    ''' The state of a board result. Aliases name the same value: an ordinary played result, the
+    ''' three adjusted scores, a serious error and a board not played each go by several names.
+    ''' Default is 0, a status that was never set.
+    ''' </summary>
+    Public Enum BoardResultStatus
+        [Default]
+        Normal
+        Regular = Normal
+        Registered = Normal
+        Played = Normal
+        Average
+        Avg = Average
+        R = Average
+        AveragePlus
+        AvgPlus = AveragePlus
+        AvPlus = AveragePlus
+        P = AveragePlus
+        AverageMinus
+        AvgMin = AverageMinus
+        AVMIN = AverageMinus
+        A = AverageMinus
+        Serious_Error
+        Q = Serious_Error
+        Not_Played
+        O = Not_Played
+        F
+        L
+        D
+        RoundSkipped
+    End Enum
+
+    ''' <summary>
+    ''' Direction of a result: None, or Direct for a result scored head to head.
+    ''' </summary>
+    Public Enum PairDirection
+        None
+        Direct
+    End Enum
+
 #End Region
 
 #Region "BoardResult Interfaces"
@@ -330,6 +370,8 @@ Namespace Interfaces
         ''' <returns>the date score</returns>
         ''' <remarks>Only the boardresults passed are used to calculate the dateScore</remarks>
         Function Calculate(results As IEnumerable(Of IBoardResult(Of TContestant))) As Integer
+
+        Property Rounding As DateScoreRounding
 
     End Interface
 #End Region
