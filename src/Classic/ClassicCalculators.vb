@@ -146,7 +146,7 @@ Public MustInherit Class ClassicMPCalculator
     End Sub
 
     Public Sub New(results As IEnumerable(Of BoardResult), Optional expectedScores As Integer = -1)
-        Me.New(expectedScores, 1)
+        MyBase.New(results, expectedScores)
     End Sub
 End Class
 
