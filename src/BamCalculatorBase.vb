@@ -17,7 +17,7 @@ Public Class BamCalculatorBase(Of TContestant, TBoardResult As BoardResultBase(O
         Me.BamTop = ImpCalculationSettings.BamTop
         Me.BamBottom = ImpCalculationSettings.BamBottom
         ' Example: a top of 2 and a bottom of 0 give an average of 1.
-        _bamAverage = (Me.BamTop - Me.BamBottom)/2
+        _bamAverage = (Me.BamTop + Me.BamBottom)/2
     End Sub
 
     Public Overridable Property BamDigitsBehindComma As Short Implements IBamCalculation(Of TContestant,TBoardResult,TMatchScore).BamDigitsBehindComma
@@ -38,15 +38,15 @@ Public Class BamCalculatorBase(Of TContestant, TBoardResult As BoardResultBase(O
         End If
 
         ' This is recomputed here because BamTop and BamBottom are settable after construction.
-        _bamAverage = (Me.BamTop - Me.BamBottom)/2
+        _bamAverage = (Me.BamTop + Me.BamBottom)/2
         For Each r As TBoardResult In BoardResults.Values
             If IsPatton Then
                 r.SetScoreMethod(ScoreMethodFlags.BamIPatton)
             Else
                 r.SetScoreMethod(ScoreMethodFlags.BAM)
             End If
-            ' The weighted board scores are added on top of this starting value.
-            r.CalculatedBamScore = BamBottom
+            ' The weighted board scores are summed from zero.
+            r.CalculatedBamScore = 0
             ' SingleOrDefault throws when more than one result is present to compare with.
             Dim teamMatesResult As IBoardResult(Of TContestant) = r.ResultsToCompareTo.SingleOrDefault
             If teamMatesResult Is Nothing Then
