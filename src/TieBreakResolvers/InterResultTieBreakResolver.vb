@@ -127,7 +127,7 @@ Public Class InterResultTieBreakResolver
             Case MatchOutcome.NotPlayed
                 Return 1
             Case Else
-                Throw New ArgumentException(String.Format("Invalid enum value for matchOutCome {0}"), CStr(matchOutcome))
+                Throw New ArgumentException(String.Format("Invalid enum value for matchOutCome {0}", CStr(matchOutcome)))
         End Select
     End Function
 
