@@ -90,6 +90,12 @@ Public Class MatchpointTests
         one.Calculate()
         Assert.Equal(2D, lone.TotalMatchpoints)
 
+        ' Alone on the board the top is 0, which becomes 2 when average is preferred.
+        one.Reset()
+        one.AddBoardResults({lone})
+        one.Calculate()
+        Assert.Equal(1D, lone.TotalMatchpoints)
+
         ' Two scores of four expected: 55 % and 65 % of 6, the mean of both when tied.
         Dim two As New ClassicNeubergMPCalculator() With {.ExpectedScores = 4}
         Dim pair = {Result("1", 420), Result("2", 450)}
