@@ -20,8 +20,9 @@ Namespace BellaLin.Framework.Ranking
         Public Function ApplyRank(participants As IEnumerable(Of TParticipant), direction As ListSortDirection,
                                   firstRank As Integer, rankOffset As Integer) As IEnumerable(Of TParticipant)
             Dim comparer = Collections.Generic.Comparer(Of T).Default
-            Dim sign = If(direction = ListSortDirection.Descending, -1, 1)
-            Dim ordered = participants.OrderBy(Function(p) p.RankableProperty, Collections.Generic.Comparer(Of T).Create(Function(x, y) sign * comparer.Compare(x, y))).ToList()
+            Dim ordered = If(direction = ListSortDirection.Descending,
+                             participants.OrderByDescending(Function(p) p.RankableProperty),
+                             participants.OrderBy(Function(p) p.RankableProperty)).ToList()
             For position = 0 To ordered.Count - 1
                 If position > 0 AndAlso comparer.Compare(ordered(position).RankableProperty, ordered(position - 1).RankableProperty) = 0 Then
                     ordered(position).Rank = ordered(position - 1).Rank
