@@ -17,14 +17,15 @@ Public MustInherit Class CalculatorBase(Of TContestant, TBoardResult As BellaLin
 
         ' Cloned so the original scores can be put back after the two runs.
         Dim originalWeightedScores = boardResult.WeightedScores.Select(Function(weightedScore) weightedScore.Clone).ToList
+        Dim expectedScores As Integer = Me.ExpectedScores
         boardResult.SetSingleWeightedScore(New WeightedScore(boardResult.OriginalResult.Value, 1, Nothing))
-        Reset()
+        Reset(expectedScores)
         AddBoardResults(boardResultsByKey.Values)
         CalculateOnce()
         Dim withErrorMatchScore As Decimal = boardResult.CalculatedMatchScore
 
         boardResult.SetSingleWeightedScore(New WeightedScore(boardResult.OriginalResultWithoutError, 1, Nothing))
-        Reset()
+        Reset(expectedScores)
         AddBoardResults(boardResultsByKey.Values)
         CalculateOnce()
 
@@ -37,7 +38,7 @@ Public MustInherit Class CalculatorBase(Of TContestant, TBoardResult As BellaLin
         Next
 
         ' Leaves the calculator loaded with the restored scores, but it is not recalculated here.
-        Reset()
+        Reset(expectedScores)
         AddBoardResults(boardResultsByKey.Values)
 
         Return errorCorrection
@@ -46,5 +47,6 @@ Public MustInherit Class CalculatorBase(Of TContestant, TBoardResult As BellaLin
     Public MustOverride Sub AddBoardResults(results As IEnumerable(Of TBoardResult))
     Protected MustOverride Function CalculateOnce() As BellaLin.Bridge.Net5.ScoreCalculation.Interfaces.IBoardResultCollection(Of TContestant, TBoardResult, TMatchScore)
     Public MustOverride Sub Reset(Optional expectedScores As Integer? = Nothing)
+    Public MustOverride Property ExpectedScores As Integer
 
 End Class

@@ -164,7 +164,7 @@ Public MustInherit Class IMPCalculatorBase(Of TContestant, TBoardResult As IBoar
     Private Sub InitializeFields()
         Me.BoardResults = New BoardResultCollectionBase(Of TContestant, TBoardResult, TMatchScore)
     End Sub
-    Public Property ExpectedScores As Integer
+    Public Overrides Property ExpectedScores As Integer
     Public MustOverride ReadOnly Property ScoreMethod As Global.Interfaces.SingleScoreMethod
     Public MustOverride Property DateScoreCalculator As IDateScore(Of TContestant)
 End Class

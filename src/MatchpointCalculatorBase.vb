@@ -45,7 +45,7 @@ Partial Public MustInherit Class MatchpointCalculatorBase(Of TContestant, TBoard
             Return SingleScoreMethod.MatchPoint
         End Get
     End Property
-    Public Overridable Property ExpectedScores As Integer Implements ICalculation(Of TContestant, TBoardResult, TMatchScore).ExpectedScores
+    Public Overrides Property ExpectedScores As Integer Implements ICalculation(Of TContestant, TBoardResult, TMatchScore).ExpectedScores
         Get
             Return _expectedScores
         End Get

@@ -134,6 +134,16 @@ Public Class MatchpointTests
         Assert.Equal(-1D, corrected.TotalMatchpoints)
         Assert.Equal(0D, gained.MatchpointCorrection)
         Assert.Equal({0D, 4D, 6D}, Totals(results.Take(3)))
+
+        ' Six expected: 0 scales to 0.5 with the error and a tie with 600 (3) to 5 without it.
+        Dim scaled As New ClassicNeubergMPCalculator() With {.ExpectedScores = 6}
+        Dim erred = New BoardResult("4", New WeightedScore(-100)) With {.OriginalResult = -100, .OriginalResultWithoutError = 600}
+        Dim board = {Result("1", 630), Result("2", 600), Result("3", 170), erred}
+        scaled.AddBoardResults(board)
+        scaled.Calculate()
+        Assert.Equal({9.5D, 6.5D, 3.5D, -4D}, Totals(board))
+        Assert.Equal(-4.5D, erred.MatchpointCorrection)
+        Assert.Equal(6, scaled.ExpectedScores)
     End Sub
 
     Private Class RunningTotalCalculator
