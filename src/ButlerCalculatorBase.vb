@@ -112,9 +112,8 @@ Public Class ButlerCalculatorBase(Of TContestant, TBoardResult As BoardResultBas
   End Function
 
   Private Function IButlerScoreCalculation_Calculate(datumScoreCalculator As Interfaces.IDateScore(Of TContestant)) As IBoardResultCollection(Of TContestant, TBoardResult, TMatchScore) Implements Interfaces.IButlerScoreCalculation(Of TContestant, TBoardResult, TMatchScore).Calculate
-    ' Goes straight to CalculateOnce. No serious-error corrections run, and the stored calculator
-    ' is not updated.
-    Return CalculateOnce(datumScoreCalculator)
+    ' Same as the public overload, so the serious-error corrections run too.
+    Return Calculate(datumScoreCalculator)
   End Function
 
   Public Overrides Function Calculate() As IBoardResultCollection(Of TContestant, TBoardResult, TMatchScore)

@@ -123,6 +123,7 @@ Public Class ImpTests
         ' Weight 0.5 is mirrored onto both ends: 1210 / 4.
         Assert.Equal(300, New DateScoreCalculator() With {.WeightDictionary = {0.5D}}.Calculate(results))
         Assert.Equal(-1, New NullDateScoreCalculator(Of String)().Calculate(results))
+
     End Sub
 
     <Fact>
@@ -166,6 +167,15 @@ Public Class ImpTests
         Assert.Equal(-10D, serious.ImpCorrection)
         Assert.Equal(3D, serious.CalculatedImps)
         Assert.Equal(-10D, serious.TotalImps)
+
+        ' Through the Butler interface the serious-error correction runs as well.
+        Dim throughInterface As IButlerScoreCalculation(Of String, BoardResult, BoardMatchScore) = New ClassicButlerCalculator(Settings)
+        Dim again = New BoardResult("6", New WeightedScore(420), 1, BoardResultStatus.Serious_Error) With {
+            .OriginalResult = -50, .OriginalResultWithoutError = 420}
+        throughInterface.AddBoardResults(FiveScores().Append(again).ToList())
+        throughInterface.Calculate(New DateScoreCalculator())
+        Assert.Equal(-10D, again.ImpCorrection)
+        Assert.Equal(-10D, again.TotalImps)
     End Sub
 
 #End Region
