@@ -36,16 +36,16 @@ Public Class DateScoreCalculatorBase(Of TContestant)
     ' With no natural scores the result is 0; the steps below need at least one result.
     If scoresCount = 0 Then Return 0
 
-    ' The percentage overwrites OmitExtremes, and the computed count stays on the instance after
-    ' the call.
-    If Me.OmitPercentage.HasValue Then Me.OmitExtremes = (scoresCount * Me.OmitPercentage.Value / 100R).RoundUpward()
+    ' The percentage replaces OmitExtremes for this call only; the property keeps its value.
+    Dim omitCount As Integer = Me.OmitExtremes
+    If Me.OmitPercentage.HasValue Then omitCount = (scoresCount * Me.OmitPercentage.Value / 100R).RoundUpward()
 
     ' If trimming both ends would remove every result, it is reduced so the central results
-    ' remain; this also overwrites OmitExtremes.
-    If scoresCount <= 2 * Me.OmitExtremes Then Me.OmitExtremes = scoresCount.Median() - 1
+    ' remain.
+    If scoresCount <= 2 * omitCount Then omitCount = scoresCount.Median() - 1
 
     ' We use the ordered sequence in both instances.
-    Dim orderedSequence = From result In newScores.OrderBy(Function(r) r.Meanscore).Skip(Me.OmitExtremes).Take(scoresCount - 2 * Me.OmitExtremes)
+    Dim orderedSequence = From result In newScores.OrderBy(Function(r) r.Meanscore).Skip(omitCount).Take(scoresCount - 2 * omitCount)
                           Select result
 
     Dim ordered = orderedSequence.ToList
@@ -63,32 +63,32 @@ Public Class DateScoreCalculatorBase(Of TContestant)
     Else
       'Use weight vector.
       Dim providedWeightCount = If(IsNothing(Me.WeightDictionary), 0, Me.WeightDictionary.Length)
-      ' This resizes the caller's weight array to the kept count, and it stays resized; new
-      ' positions get weight 1.
-      ReDim Preserve Me.WeightDictionary(scoresCount - 1)
+      ' A copy of the caller's weights is sized to the kept count; new positions get weight 1.
+      Dim weights As Decimal() = Me.WeightDictionary?.ToArray()
+      ReDim Preserve weights(scoresCount - 1)
       For i = providedWeightCount To scoresCount - 1
-        Me.WeightDictionary(i) = 1D
+        weights(i) = 1D
       Next
 
       If scoresCount > 2 Then
         ' Front weights are mirrored onto the back so both ends weigh alike: for seven results
         ' with weights {0.3}, positions 0 and 6 get 0.3.
         For i = 1 To middleIndex - 1
-          Me.WeightDictionary(scoresCount - i) = Me.WeightDictionary(i - 1)
+          weights(scoresCount - i) = weights(i - 1)
         Next
       Else
         ' With one or two results every weight is 1, giving a plain mean.
         For i = 1 To scoresCount
-          Me.WeightDictionary(i - 1) = 1D
+          weights(i - 1) = 1D
         Next
       End If
 
       avg = 0D
       For i = 0 To scoresCount - 1
-        avg += ordered(i).Meanscore * Me.WeightDictionary(i)
+        avg += ordered(i).Meanscore * weights(i)
       Next
       ' Dividing by the weight total means the weights need not add up to one.
-      avg = avg.SafeDivideBy(Me.WeightDictionary.Sum, 0D)
+      avg = avg.SafeDivideBy(weights.Sum, 0D)
     End If
 
     Select Case effectiveRounding

@@ -12,8 +12,7 @@ Public Class OmitWeightedTenPercentDateScoreCalculator(Of TConestant)
   ''' </summary>
   ''' <returns>Rounded date table score.</returns>
   Public Overrides Function Calculate(results As IEnumerable(Of IBoardResult(Of TConestant))) As Integer
-    ' The base overwrites OmitExtremes and WeightDictionary, so every setting is reset on each
-    ' call.
+    ' Every setting is reset on each call, from the number of results.
     Me.UseMedian = False
     Me.Rounding = DateScoreRounding.ToZero
 

@@ -54,8 +54,8 @@ Public Class WEKOCapableDateScoreCalculatorBase(Of TContestant)
             Select Case resultCount
                 Case 0 To 3
                     Me.OmitExtremes = 0
-                    ' A zero percentage still has a value, so the base derives OmitExtremes from
-                    ' it and does not use the zero set above.
+                    ' A zero percentage still has a value, so the base derives the omitted count
+                    ' from it and does not use the zero set above.
                     Me.OmitPercentage = 0
                     Me.WeightDictionary = Nothing
                 Case 4 To 5

@@ -124,6 +124,13 @@ Public Class ImpTests
         Assert.Equal(300, New DateScoreCalculator() With {.WeightDictionary = {0.5D}}.Calculate(results))
         Assert.Equal(-1, New NullDateScoreCalculator(Of String)().Calculate(results))
 
+        ' A call with only two results leaves the settings as they were set.
+        Dim omitting As New DateScoreCalculator() With {.OmitExtremes = 1}
+        Dim weighing As New DateScoreCalculator() With {.WeightDictionary = {0.5D}}
+        Assert.Equal(420, omitting.Calculate(results.Take(2)))
+        Assert.Equal(420, weighing.Calculate(results.Take(2)))
+        Assert.Equal(330, omitting.Calculate(results))
+        Assert.Equal(300, weighing.Calculate(results))
     End Sub
 
     <Fact>
