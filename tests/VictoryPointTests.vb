@@ -118,6 +118,14 @@ Public Class VictoryPointTests
         Assert.Equal(VPValidationErrorCodes.MissingValuesError, Assert.Single(gapErrors).Errorcode)
         Assert.Equal(3, gapErrors(0).Imps)
         Assert.Equal(VPValidationErrorCodes.DuplicateValuesError, Assert.Single(overlapErrors).Errorcode)
+
+        ' A board group, the first or a later one, that starts above the table's lowest imp value.
+        Dim firstStartsHigh As New List(Of VictoryPointElement) From {New NBBVP(6, 6, 1, 999, 10), New NBBVP(7, 7, 0, 999, 10)}
+        Dim laterStartsHigh As New List(Of VictoryPointElement) From {New NBBVP(6, 6, 0, 999, 10), New NBBVP(7, 7, 1, 999, 10)}
+        For Each table In {firstStartsHigh, laterStartsHigh}
+            Dim errors = DirectCast(checkTable.Invoke(calculator, {table}), List(Of VPRowValidationError))
+            Assert.Equal(VPValidationErrorCodes.MissingValuesError, Assert.Single(errors).Errorcode)
+        Next
     End Sub
 
 End Class

@@ -140,13 +140,13 @@ Public MustInherit Class TableBasedVictoryPointsCalculator
             End If
             If tableRecord.ImpsUpper < tableRecord.ImpsLower Then
                 errorList.Add(
-                    New VPRowValidationError(VPValidationErrorCodes.IntervalErrorNumberOfBoards,
+                    New VPRowValidationError(VPValidationErrorCodes.IntervalErrorImps,
                                 tableRecord.NumberOfBoardsLower, tableRecord.ImpsLower, Nothing, Nothing))
             End If
 
             If previousTableRecord Is Nothing Then
                 ' Check that first imp value encountered is low enough
-                If tableRecord.ImpsLower < minImpsLower Then
+                If tableRecord.ImpsLower > minImpsLower Then
                     errorList.Add(
                         New VPRowValidationError(VPValidationErrorCodes.MissingValuesError,
                                 tableRecord.NumberOfBoardsLower - 1, tableRecord.ImpsLower, Nothing, Nothing))
@@ -199,7 +199,7 @@ Public MustInherit Class TableBasedVictoryPointsCalculator
                                 Nothing))
                     End If
 
-                    If tableRecord.ImpsLower < minImpsLower Then
+                    If tableRecord.ImpsLower > minImpsLower Then
                         ' We have reached the start of the table
                         errorList.Add(
                             New VPRowValidationError(VPValidationErrorCodes.MissingValuesError,
