@@ -46,11 +46,13 @@ Public Class BoardResultCollectionBase(Of TContestant, TBoardResult As Interface
     ''' <remarks></remarks>
     Public Overloads Sub Add(boardResult As TBoardResult) Implements Interfaces.IBoardResultCollection(Of TContestant, TBoardResult, TMatchScore).Add
 
+        ' Add boardresult into directory; a duplicate BoardKey fails here, before its scores are counted.
+        MyBase.Add(boardResult.BoardKey, boardResult)
+
         ' Create a list of frequencies
         For Each f In boardResult.GetFractionalScores()
 
-            ' Both dictionaries are always added to together. A duplicate BoardKey fails at
-            ' the insert below only after its scores have been counted.
+            ' Both dictionaries are always added to together.
             If Me.Fractions.ContainsKey(f.PointScore) Then
                 Me.Fractions(f.PointScore).Frequency += f.Fraction
                 ' Fractions accumulates the total, and this copies it across. For example,
@@ -64,9 +66,6 @@ Public Class BoardResultCollectionBase(Of TContestant, TBoardResult As Interface
             Me.Frequencies(f.PointScore).BoardResults.Add(boardResult)
 
         Next
-
-        ' Add boardresult into directory
-        MyBase.Add(boardResult.BoardKey, boardResult)
     End Sub
 
 
