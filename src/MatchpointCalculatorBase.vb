@@ -193,9 +193,9 @@ Partial Public MustInherit Class MatchpointCalculatorBase(Of TContestant, TBoard
             ExpectedScores = ActualScores
         End If
 
-        ' Subtracts the number of entries, not their frequencies, for results without a
-        ' natural score.
-        ActualScores = ActualScores - (From value In Boardresults.Values
+        ' Counted afresh from the results each run, so a second run does not subtract again. It
+        ' subtracts the number of entries, not their frequencies, for results without a natural score.
+        ActualScores = Boardresults.Values.Sum(Function(value) value.Frequency) - (From value In Boardresults.Values
                                        Where Not value.HasNaturalScore
                                        Select value).Count
 
