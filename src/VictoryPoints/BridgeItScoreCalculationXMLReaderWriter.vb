@@ -84,16 +84,16 @@ Namespace VictoryPoints
 
 			If File.Exists(fullFilePath) Then
 
-				Dim fileStream As New FileStream(fullFilePath, FileMode.Open, FileAccess.Read)
-				Dim deserializer As New DataContractSerializer(GetType(Container))
-				Dim deserialized As Container = CType(deserializer.ReadObject(fileStream), Container)
-				listFromXml = deserialized.VPTable
-				VictoryPointElement.MinImps = deserialized.MinImps
-				VictoryPointElement.MaxImps = deserialized.MaxImps
-				VictoryPointElement.MinNumberOfBoards = deserialized.MinNumberOfBoards
-				VictoryPointElement.MaxNumberOfBoards = deserialized.MaxNumberOfBoards
-				fileStream.Close()
-				Return listFromXml
+				Using fileStream As New FileStream(fullFilePath, FileMode.Open, FileAccess.Read)
+					Dim deserializer As New DataContractSerializer(GetType(Container))
+					Dim deserialized As Container = CType(deserializer.ReadObject(fileStream), Container)
+					listFromXml = deserialized.VPTable
+					VictoryPointElement.MinImps = deserialized.MinImps
+					VictoryPointElement.MaxImps = deserialized.MaxImps
+					VictoryPointElement.MinNumberOfBoards = deserialized.MinNumberOfBoards
+					VictoryPointElement.MaxNumberOfBoards = deserialized.MaxNumberOfBoards
+					Return listFromXml
+				End Using
 
 			Else
 
