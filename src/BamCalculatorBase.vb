@@ -68,12 +68,12 @@ Public Class BamCalculatorBase(Of TContestant, TBoardResult As BoardResultBase(O
     Private Sub CalculateWeightedScoresForResult(ByRef result As TBoardResult, teamMatesResult As IBoardResult(Of TContestant))
         ' Every pairing of fractional scores is weighted by the product of both fractions. For
         ' example, a split of 0.5 and 0.5 against a single 1.0 weights each pairing by 0.5.
-        For Each sorter In result.GetFractionalScores(False)
-            For Each sortee In teamMatesResult.GetFractionalScores(False)
+        For Each ourScore In result.GetFractionalScores(False)
+            For Each teamMatesScore In teamMatesResult.GetFractionalScores(False)
                 result.CalculatedBamScore = result.CalculatedBamScore +
-                                            GetBamScore(CShort(CType(sorter, IWeightedScore).PointScore),
-                                                        CShort(CType(sortee, IWeightedScore).PointScore))*
-                                            sorter.Fraction*sortee.Fraction
+                                            GetBamScore(CShort(CType(ourScore, IWeightedScore).PointScore),
+                                                        CShort(CType(teamMatesScore, IWeightedScore).PointScore))*
+                                            ourScore.Fraction*teamMatesScore.Fraction
             Next
         Next
 

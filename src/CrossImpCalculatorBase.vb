@@ -54,14 +54,14 @@ Public Class CrossIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultB
     ' With DivideByNumberOfPlays, 10 results of which 8 played give a divider of 7, and it never
     ' drops below 1. Otherwise plays minus one is set against results minus one.
     Dim divider As Decimal = If(DivideByNumberOfPlays, New Decimal(System.Math.Max(1, numberOfPlays - 1)), System.Math.Max(0, numberOfPlays - 1).SafeDivideBy(New Decimal(System.Math.Max(1, numberOfResults)), New Decimal(numberOfResults)))
-    For Each laMatchScore In Frequencies.Values
-      For Each el In laScores
+    For Each matchScore In Frequencies.Values
+      For Each otherScore In laScores
         ' Each score is compared with every table entry, itself included, weighted by how often
         ' that score occurs.
-        laMatchScore.MatchScore += GetIMPs(CShort(laMatchScore.Score), CShort(el.Score)) * el.Frequency
+        matchScore.MatchScore += GetIMPs(CShort(matchScore.Score), CShort(otherScore.Score)) * otherScore.Frequency
       Next
       ' A zero divider yields 0 rather than a division error.
-      laMatchScore.MatchScore = If(divider <> 0, laMatchScore.MatchScore / divider, 0)
+      matchScore.MatchScore = If(divider <> 0, matchScore.MatchScore / divider, 0)
     Next
 
     For Each result In BoardResults.Values

@@ -3,15 +3,15 @@ Imports BellaLin.Bridge.Net5.ScoreCalculation.Interfaces
   ''' Date score calculator which omits 10% of the results from the calculation 
   ''' and weights the first and last as a portion of total votes less than on.
   ''' </summary>
-  ''' <typeparam name="TConestant">Contestant type</typeparam>
-Public Class OmitWeightedTenPercentDateScoreCalculator(Of TConestant)
-    Inherits DateScoreCalculatorBase(Of TConestant)
+  ''' <typeparam name="TContestant">Contestant type</typeparam>
+Public Class OmitWeightedTenPercentDateScoreCalculator(Of TContestant)
+    Inherits DateScoreCalculatorBase(Of TContestant)
 
   ''' <summary>
   ''' Score results from <paramref name="results" />
   ''' </summary>
   ''' <returns>Rounded date table score.</returns>
-  Public Overrides Function Calculate(results As IEnumerable(Of IBoardResult(Of TConestant))) As Integer
+  Public Overrides Function Calculate(results As IEnumerable(Of IBoardResult(Of TContestant))) As Integer
     ' Every setting is reset on each call, from the number of results.
     Me.UseMedian = False
     Me.Rounding = DateScoreRounding.ToZero
@@ -34,14 +34,14 @@ Public Class OmitWeightedTenPercentDateScoreCalculator(Of TConestant)
         ' With ten or more results, a tenth, rounded down, is omitted at each end, and the
         ' remainder sets the outer weight. 27 results omit 2 per end and weight the outer kept
         ' pair 0.3. A multiple of ten keeps equal weights.
-        Dim exact As Decimal = Math.Floor(freqTotal / 10D)
-        Me.OmitExtremes = CInt(exact)
+        Dim omittedPerEnd As Decimal = Math.Floor(freqTotal / 10D)
+        Me.OmitExtremes = CInt(omittedPerEnd)
         Dim remainder As Integer = freqTotal Mod 10
         Dim weightList As New Generic.List(Of Decimal)
         If remainder > 0 Then
           weightList.Add(FirstAndLastResultWeight(remainder))
-          Dim allVar As Decimal = (freqTotal - Me.OmitExtremes * 2) / 2D
-          weightList.AddRange(Enumerable.Repeat(1D, CInt(allVar)))
+          Dim halfOfKeptResults As Decimal = (freqTotal - Me.OmitExtremes * 2) / 2D
+          weightList.AddRange(Enumerable.Repeat(1D, CInt(halfOfKeptResults)))
           Me.WeightDictionary = weightList.ToArray
         End If
     End Select

@@ -52,11 +52,11 @@ Public Class TeamIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultBa
             End If
             ' SingleOrDefault throws when there is more than one result to compare to, so each
             ' result may have at most one counterpart.
-            Dim mp = (From r In bk.Value.ResultsToCompareTo).SingleOrDefault
-            If mp IsNot Nothing Then
-                If mp.OriginalResult.HasValue Then
-                    Dim correction = CalculateSeriousErrorCorrection(mp.BoardKey, mp, BoardResults.Values)
-                    mp.ImpCorrection = correction
+            Dim counterpart = (From r In bk.Value.ResultsToCompareTo).SingleOrDefault
+            If counterpart IsNot Nothing Then
+                If counterpart.OriginalResult.HasValue Then
+                    Dim correction = CalculateSeriousErrorCorrection(counterpart.BoardKey, counterpart, BoardResults.Values)
+                    counterpart.ImpCorrection = correction
                 End If
             End If
         Next
@@ -72,19 +72,19 @@ Public Class TeamIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultBa
             br.SetScoreMethod(SingleScoreMethod.TeamImp)
             ' Reset to zero because the fractional loop below accumulates into CalculatedImps.
             br.CalculatedImps = Decimal.Zero
-            Dim m2 = (From r In br.ResultsToCompareTo).SingleOrDefault
-            If m2 IsNot Nothing Then
+            Dim counterpart = (From r In br.ResultsToCompareTo).SingleOrDefault
+            If counterpart IsNot Nothing Then
                 ' MP (not bam)
                 'MP's can be served as preset scores == average, minus or plus.
-                If Not br.HasNaturalScore OrElse Not m2.HasNaturalScore Then
+                If Not br.HasNaturalScore OrElse Not counterpart.HasNaturalScore Then
                     If br.Status = BoardResultStatus.Average Then
-                        If m2.Status <> BoardResultStatus.AveragePlus Then
+                        If counterpart.Status <> BoardResultStatus.AveragePlus Then
                             br.TotalImps = ImpCalculationSettings.TeamImpAveragePlus
                         Else
                             br.TotalImps = ImpCalculationSettings.TeamImpAverage
                         End If
                     End If
-                    If m2.Status = BoardResultStatus.Average Then
+                    If counterpart.Status = BoardResultStatus.Average Then
                         If br.Status <> BoardResultStatus.AveragePlus Then
                             br.TotalImps = ImpCalculationSettings.TeamImpAveragePlus
                         Else
@@ -92,13 +92,13 @@ Public Class TeamIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultBa
                         End If
                     End If
                     If br.Status = BoardResultStatus.AveragePlus Then
-                        If m2.Status <> BoardResultStatus.Average Then
+                        If counterpart.Status <> BoardResultStatus.Average Then
                             br.TotalImps = ImpCalculationSettings.TeamImpAverageMinus
                         Else
                             br.TotalImps = ImpCalculationSettings.TeamImpAverage
                         End If
                     End If
-                    If m2.Status = BoardResultStatus.AveragePlus Then
+                    If counterpart.Status = BoardResultStatus.AveragePlus Then
                         If br.Status <> BoardResultStatus.Average Then
                             br.TotalImps = ImpCalculationSettings.TeamImpAverageMinus
                         Else
@@ -108,13 +108,13 @@ Public Class TeamIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultBa
                     ' Both sides get the preset value; ImpCorrection is not added on this
                     ' path.
                     br.CalculatedImps = br.TotalImps
-                    m2.CalculatedImps = br.TotalImps
+                    counterpart.CalculatedImps = br.TotalImps
                 Else
                     ' Each pairing of fractional scores adds GetIMPs weighted by both
                     ' fractions. Example: home split 0.5 and 0.5 against one out score of
                     ' fraction 1 gives two terms, each weighted 0.5.
                     For Each homeTeamRelativeScore In br.GetFractionalScores(True)
-                        For Each outTeamRelativeScore In m2.GetFractionalScores(True)
+                        For Each outTeamRelativeScore In counterpart.GetFractionalScores(True)
                             br.CalculatedImps = br.CalculatedImps + GetIMPs(homeTeamRelativeScore.PointScore, (-1) * outTeamRelativeScore.PointScore) * homeTeamRelativeScore.Fraction * outTeamRelativeScore.Fraction
                         Next
                     Next
@@ -123,16 +123,16 @@ Public Class TeamIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultBa
                     br.CalculatedImps = br.CalculatedImps.RoundTowards(Decimal.Zero, DigitsBehindComma)
                     ' On a skipped round CalculatedImps still holds the computed value, but
                     ' only the two corrections count toward TotalImps.
-                    If br.Status = BoardResultStatus.RoundSkipped OrElse m2.Status = BoardResultStatus.RoundSkipped Then
-                        br.TotalImps = br.ImpCorrection + CType(m2, IBoardResult(Of TContestant)).ImpCorrection
+                    If br.Status = BoardResultStatus.RoundSkipped OrElse counterpart.Status = BoardResultStatus.RoundSkipped Then
+                        br.TotalImps = br.ImpCorrection + CType(counterpart, IBoardResult(Of TContestant)).ImpCorrection
                     Else
-                        br.TotalImps = br.CalculatedImps + br.ImpCorrection + CType(m2, IBoardResult(Of TContestant)).ImpCorrection
+                        br.TotalImps = br.CalculatedImps + br.ImpCorrection + CType(counterpart, IBoardResult(Of TContestant)).ImpCorrection
                     End If
                 End If
                 ' The counterpart receives the same CalculatedImps and TotalImps as br, with
                 ' the same sign.
-                m2.CalculatedImps = br.CalculatedImps
-                m2.TotalImps = br.TotalImps
+                counterpart.CalculatedImps = br.CalculatedImps
+                counterpart.TotalImps = br.TotalImps
             End If
         Next
 

@@ -35,9 +35,9 @@ Public Class MatchpointCalculationGroupCalculator(Of TParticipant As {BellaLin.F
     ''' </summary>
     Public Overrides Sub ApplyAverageMinusAndPlus()
         For Each group In ResultsByParticipant
-            Dim resultsByParticipant As MatchResultCollection(Of TParticipant) = group.Value
+            Dim participantResults As MatchResultCollection(Of TParticipant) = group.Value
 
-            For Each matchResult In resultsByParticipant
+            For Each matchResult In participantResults
                 If matchResult.HasSpecialScore Then
                     If matchResult.SpecialScore = BoardResultStatus.AvgPlus Then
                         matchResult.SetSpecialScore(BoardResultStatus.AvgPlus, average60)
@@ -49,13 +49,13 @@ Public Class MatchpointCalculationGroupCalculator(Of TParticipant As {BellaLin.F
                 End If
             Next
 
-            Dim validScoreResults As IEnumerable(Of IMatchScore(Of TParticipant)) = resultsByParticipant.NormalScores
+            Dim validScoreResults As IEnumerable(Of IMatchScore(Of TParticipant)) = participantResults.NormalScores
             If validScoreResults.Any Then
                 ' Example: Top 10 and normal scores 7 and 8 give 15 / 20 = 0.75, so each AvgPlus
                 ' result becomes 7.5 points.
                 Dim possiblePlayedMatches As Integer = Top * validScoreResults.Count
                 ' FIXED: Use the matchscore, not the resulting number of points!
-                Dim averageResult As Decimal = resultsByParticipant.SumOfNormalScores.SafeDivideBy(possiblePlayedMatches, 0D)
+                Dim averageResult As Decimal = participantResults.SumOfNormalScores.SafeDivideBy(possiblePlayedMatches, 0D)
                 ' FIXED: Calculated with the Matchscore.
                 Dim averagePlus As Boolean = averageResult > 0.60D
                 Dim averageMin As Boolean = averageResult < 0.40D

@@ -59,9 +59,9 @@ Namespace TieBreakResolvers
             ' count is the 1-based position in sorted order. Example: three entries at rank 1 with
             ' values 5, 5 and 3: the second shares rank 1 with the first, and the third becomes
             ' rank 3.
-            For Each br In ranked
+            For Each participantId In ranked
                 count += 1
-                Dim result = _results.Item(br)
+                Dim result = _results.Item(participantId)
                 If count <> 1 Then
                     ' A rank below the previous entry's rank is raised to it, so ranks never
                     ' decrease along the sorted order.

@@ -99,11 +99,11 @@ Public Class InterResultTieBreakResolver
 
         ' Order matters: saldo breaks what points leave tied. Each resolver overwrites
         ' CompareValue.
-        Dim resolver1 As ITieBreakResolution = New MatchresultpointsTieBreakResolver(_results)
-        _results = resolver1.Resolve()
+        Dim pointsResolver As ITieBreakResolution = New MatchresultpointsTieBreakResolver(_results)
+        _results = pointsResolver.Resolve()
 
-        Dim resolver2 As ITieBreakResolution = New MatchSaldoTotalTieBreakResolver(_results)
-        _results = resolver2.Resolve()
+        Dim saldoResolver As ITieBreakResolution = New MatchSaldoTotalTieBreakResolver(_results)
+        _results = saldoResolver.Resolve()
 
         Return _results
     End Function

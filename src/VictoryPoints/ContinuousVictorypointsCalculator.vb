@@ -17,7 +17,7 @@ Namespace VictoryPoints
 
 			Dim maximumWin As Decimal = CalculateMaximumWin(numberOfBoards)
 
-			Dim TempDec As Decimal
+			Dim victoryPoints As Decimal
 			Dim value As Decimal
 
 			' Differences beyond the maximum win get the full 2 * midpoint, mirrored to 0 below
@@ -34,13 +34,13 @@ Namespace VictoryPoints
 
 				'Calculate score for all [possible] Imp values
 				For i = 0 To Math.Ceiling(maximumWin)
-					TempDec = (1 - 0.23606797749979 ^ (i / maximumWin)) / 0.76393202250021
+					victoryPoints = (1 - 0.23606797749979 ^ (i / maximumWin)) / 0.76393202250021
 
 					'Initial value for vp match
-					TempDec = _midPoint + _midPoint * TempDec
+					victoryPoints = _midPoint + _midPoint * victoryPoints
 
 					'Cap at maximum vp and round off for array element
-					subResult(i) = Math.Min(Math.Floor(100 * TempDec + 0.5) / 100, (2 * _midPoint))
+					subResult(i) = Math.Min(Math.Floor(100 * victoryPoints + 0.5) / 100, (2 * _midPoint))
 				Next
 
 				'Loop through, switching any elements where the second derivative is positive.

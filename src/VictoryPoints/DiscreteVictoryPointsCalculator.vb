@@ -16,15 +16,15 @@ Namespace VictoryPoints
 
     Dim VPMatchScore As Decimal
     Dim maximumWin As Decimal
-    Dim ValueCount As Integer
+    Dim negativeElementIndex As Integer
     Dim ImpLevels() As Integer = New Integer(_midPoint + 1) {}
     Dim i As Integer
     Dim DoubleDiffArray() As Integer = New Integer(_midPoint + 1) {}
     Dim impAbs As Decimal
-    Dim MeanImpValue As Decimal
+    Dim meanVpValue As Decimal
     Dim value As Decimal
 
-    ValueCount = 2
+    negativeElementIndex = 2
 
     impAbs = Math.Abs(imps)
 
@@ -40,8 +40,8 @@ Namespace VictoryPoints
       For i = 1 To _midPoint
         ' Threshold i is the imp difference where the continuous scale reaches midpoint + i - 0.5;
         ' with midpoint 10, i = 1 gives 10.5.
-        MeanImpValue = _midPoint - 0.5 + i
-        ImpLevels(i) = Math.Floor(ConvertVPtoIMP(numberOfBoards, MeanImpValue))
+        meanVpValue = _midPoint - 0.5 + i
+        ImpLevels(i) = Math.Floor(ConvertVPtoIMP(numberOfBoards, meanVpValue))
       Next
       ' Index 0 mirrors threshold 1 below zero, so the second difference at index 2 has a left
       ' neighbour.
@@ -55,27 +55,27 @@ Namespace VictoryPoints
 
       ' Each pass lowers one threshold by an imp and updates the three second differences it
       ' touches, until none is negative.
-      While ValueCount <> -1
-        ValueCount = FirstNegativeElement(DoubleDiffArray)
-        If ValueCount <> -1 Then
-          ImpLevels(ValueCount - 1) -= 1
+      While negativeElementIndex <> -1
+        negativeElementIndex = FirstNegativeElement(DoubleDiffArray)
+        If negativeElementIndex <> -1 Then
+          ImpLevels(negativeElementIndex - 1) -= 1
 
-          DoubleDiffArray(ValueCount - 1) -= 1
-          DoubleDiffArray(ValueCount) += 2
-          DoubleDiffArray(ValueCount + 1) -= 1
+          DoubleDiffArray(negativeElementIndex - 1) -= 1
+          DoubleDiffArray(negativeElementIndex) += 2
+          DoubleDiffArray(negativeElementIndex + 1) -= 1
         End If
       End While
 
-      Dim intExitFlag As Boolean
-      intExitFlag = False
+      Dim thresholdReached As Boolean
+      thresholdReached = False
       i = 0
 
-      While intExitFlag = False
+      While thresholdReached = False
         i += 1
         ' Stops at the first threshold that reaches the difference; if none does, i ends at
         ' midpoint + 1, the full 2 * midpoint.
         If ImpLevels(i) >= impAbs Or i = _midPoint + 1 Then
-          intExitFlag = True
+          thresholdReached = True
         End If
       End While
 

@@ -304,11 +304,11 @@ Public MustInherit Class TableBasedVictoryPointsCalculator
             Return 0
         End If
         Dim absImps As Integer = Math.Abs(imps)
-        Dim scorevar As Integer
+        Dim score As Integer
         ' Example: imps = -5 looks up the row containing 5 and returns its PointsLoser. imps = 0
         ' also takes PointsLoser, because only a positive margin selects PointsWinner. IIf returns
         ' Object, hence the CInt below.
-        Dim listTemp = (From tablerecord As VictoryPointElement In pointsTable
+        Dim matchingPoints = (From tablerecord As VictoryPointElement In pointsTable
                         Where (tablerecord.NumberOfBoardsLower <= numberOfBoards _
             AndAlso tablerecord.NumberOfBoardsUpper >= numberOfBoards _
             AndAlso tablerecord.ImpsLower <= absImps _
@@ -317,14 +317,14 @@ Public MustInherit Class TableBasedVictoryPointsCalculator
 
         ' Exactly one row must match. Zero or several matches throw ArgumentException, so gaps or
         ' overlaps in a table that was never validated show up here.
-        If listTemp.Count = 1 Then
-            scorevar = CInt(listTemp(0))
-        ElseIf listTemp.Count = 0 Then
+        If matchingPoints.Count = 1 Then
+            score = CInt(matchingPoints(0))
+        ElseIf matchingPoints.Count = 0 Then
             Throw New ArgumentException($"No result found in the table for this combination numberOfBoards = {CStr(numberOfBoards)} and imps = {CStr(imps)}.")
-        ElseIf listTemp.Count > 1 Then
+        ElseIf matchingPoints.Count > 1 Then
             Throw New ArgumentException($"More than one result found in the table for this combination numberOfBoards = {CStr(numberOfBoards)} and imps ={CStr(imps)}.")
         End If
-        Return scorevar
+        Return score
     End Function
 
     ''' <summary>
