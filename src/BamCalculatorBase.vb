@@ -55,7 +55,7 @@ Public Class BamCalculatorBase(Of TContestant, TBoardResult As BoardResultBase(O
                 r.CalculatedBamScore = Me.BamAverage
             Else
                 CalculateWeightedScoresForResult(r, teamMatesResult)
-                r.TotalBamScore = r.CalculatedBamScore + DirectCast(r, BoardResultBase(Of TContestant)).BamCorrection
+                r.TotalBamScore = r.CalculatedBamScore + r.BamCorrection
                 r.TotalBamScore = r.TotalBamScore.RoundTowards(Me.BamAverage, BamDigitsBehindComma)
                 ' Both tables of the team receive the same score, so each pair is scored only
                 ' once.
@@ -71,8 +71,8 @@ Public Class BamCalculatorBase(Of TContestant, TBoardResult As BoardResultBase(O
         For Each ourScore In result.GetFractionalScores(False)
             For Each teamMatesScore In teamMatesResult.GetFractionalScores(False)
                 result.CalculatedBamScore = result.CalculatedBamScore +
-                                            GetBamScore(CShort(CType(ourScore, IWeightedScore).PointScore),
-                                                        CShort(CType(teamMatesScore, IWeightedScore).PointScore))*
+                                            GetBamScore(CShort(ourScore.PointScore),
+                                                        CShort(teamMatesScore.PointScore))*
                                             ourScore.Fraction*teamMatesScore.Fraction
             Next
         Next

@@ -47,8 +47,7 @@ Public Class ButlerCalculatorBase(Of TContestant, TBoardResult As BoardResultBas
     ' Corrections are computed before the single scoring pass, which reads ImpCorrection.
     For Each result In BoardResults
       If result.Value.OriginalResult.HasValue Then
-        Dim datumScoreCorrection As Decimal = CalculateSeriousErrorCorrection(result.Key, result.Value, BoardResults.Values)
-        result.Value.ImpCorrection = datumScoreCorrection
+        result.Value.ImpCorrection = CalculateSeriousErrorCorrection(result.Key, result.Value, BoardResults.Values)
       End If
     Next
     Return CalculateOnce(dateScoreCalculator)
@@ -82,11 +81,11 @@ Public Class ButlerCalculatorBase(Of TContestant, TBoardResult As BoardResultBas
         ' until rounding.
         Select Case result.Status
           Case Interfaces.BoardResultStatus.AverageMinus
-            result.TotalImps = New Decimal(ImpCalculationSettings.ButlerImpAverageMinus)
+            result.TotalImps = ImpCalculationSettings.ButlerImpAverageMinus
           Case Interfaces.BoardResultStatus.Average
-            result.TotalImps = New Decimal(ImpCalculationSettings.ButlerImpAverage)
+            result.TotalImps = ImpCalculationSettings.ButlerImpAverage
           Case Interfaces.BoardResultStatus.AveragePlus
-            result.TotalImps = New Decimal(ImpCalculationSettings.ButlerImpAveragePlus)
+            result.TotalImps = ImpCalculationSettings.ButlerImpAveragePlus
         End Select
         result.CalculatedImps = result.TotalImps
       Else

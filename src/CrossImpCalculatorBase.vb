@@ -39,15 +39,13 @@ Public Class CrossIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultB
     ' CalculateOnce reads ImpCorrection.
     For Each result In BoardResults
       If result.Value.OriginalResult.HasValue Then
-        Dim datumScoreCorrection As Decimal = CalculateSeriousErrorCorrection(result.Key, result.Value, BoardResults.Values)
-        result.Value.ImpCorrection = datumScoreCorrection
+        result.Value.ImpCorrection = CalculateSeriousErrorCorrection(result.Key, result.Value, BoardResults.Values)
       End If
     Next
     Return CalculateOnce()
   End Function
 
   Protected Overrides Function CalculateOnce() As IBoardResultCollection(Of TContestant, TBoardResult, TMatchScore)
-    Dim laScores = Frequencies.Values
     ' The number of other results each one is compared with.
     Dim numberOfResults As Integer = BoardResults.Count - 1
     Dim numberOfPlays As Integer = BoardResults.Values.AsEnumerable.Count(Function(result) result.Status = Interfaces.BoardResultStatus.Played)
@@ -55,7 +53,7 @@ Public Class CrossIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultB
     ' drops below 1. Otherwise plays minus one is set against results minus one.
     Dim divider As Decimal = If(DivideByNumberOfPlays, New Decimal(System.Math.Max(1, numberOfPlays - 1)), System.Math.Max(0, numberOfPlays - 1).SafeDivideBy(New Decimal(System.Math.Max(1, numberOfResults)), New Decimal(numberOfResults)))
     For Each matchScore In Frequencies.Values
-      For Each otherScore In laScores
+      For Each otherScore In Frequencies.Values
         ' Each score is compared with every table entry, itself included, weighted by how often
         ' that score occurs.
         matchScore.MatchScore += GetIMPs(CShort(matchScore.Score), CShort(otherScore.Score)) * otherScore.Frequency

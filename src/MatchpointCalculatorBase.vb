@@ -173,10 +173,7 @@ Partial Public MustInherit Class MatchpointCalculatorBase(Of TContestant, TBoard
         For Each boardresult In Boardresults
             With boardresult.Value
                 If .OriginalResult.HasValue Then
-                    Dim correction = Me.CalculateSeriousErrorCorrection(boardresult.Key, boardresult.Value, Me.Boardresults.Values)
-                    With boardresult.Value
-                        .MatchpointCorrection = correction
-                    End With
+                    .MatchpointCorrection = Me.CalculateSeriousErrorCorrection(boardresult.Key, boardresult.Value, Me.Boardresults.Values)
                 End If
             End With
         Next
@@ -362,8 +359,7 @@ Partial Public MustInherit Class MatchpointCalculatorBase(Of TContestant, TBoard
         'some are 0 (a,d,r,p) but since their frequencies in the matchscores, those are taken out automaticaly... 
 
         scoreMPs.MatchScore = scoreMPs.Frequency + previousScoreMPs.Frequency + previousScoreMPs.MatchScore
-        previousScoreMPs = scoreMPs
-        Return previousScoreMPs
+        Return scoreMPs
     End Function
 #End Region
 

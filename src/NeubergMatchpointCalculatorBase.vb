@@ -23,9 +23,7 @@ Public Class NeubergMatchpointCalculatorBase(Of TContestant, TBoardResult As IBo
         ' Guards the division by ActualScores in ApplyNeuberg.
         If ActualScores = 0 Then Exit Sub
 
-        Dim previousScoreMPs As TMatchScore
-
-        previousScoreMPs = Fractions(LowestPointScore) ' (-1, 0)
+        Dim previousScoreMPs As TMatchScore = Fractions(LowestPointScore) ' (-1, 0)
         ' Fractions.Values includes the seed. Paired with itself it stays at -1, because its
         ' frequency is 0.
         For Each scoreMPs In Fractions.Values

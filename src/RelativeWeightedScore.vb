@@ -22,7 +22,6 @@ Public Class RelativeWeightedScore
     Public Overloads Function Clone() As IRelativeWeightedScore Implements IRelativeWeightedScore.Clone
         ' The wrapping constructor resets Fraction to 0, so it is copied again after
         ' construction.
-        Dim Retval As IWeightedScore = MyBase.Clone()
-        Return New RelativeWeightedScore(Retval) With {.Fraction = Me.Fraction}
+        Return New RelativeWeightedScore(MyBase.Clone()) With {.Fraction = Me.Fraction}
     End Function
 End Class

@@ -47,16 +47,14 @@ Public Class TeamIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultBa
         ' CalculateOnce runs, because CalculateOnce adds ImpCorrection into TotalImps.
         For Each bk In BoardResults
             If bk.Value.OriginalResult.HasValue Then
-                Dim correction = CalculateSeriousErrorCorrection(bk.Key, bk.Value, BoardResults.Values)
-                bk.Value.ImpCorrection = correction
+                bk.Value.ImpCorrection = CalculateSeriousErrorCorrection(bk.Key, bk.Value, BoardResults.Values)
             End If
             ' SingleOrDefault throws when there is more than one result to compare to, so each
             ' result may have at most one counterpart.
-            Dim counterpart = (From r In bk.Value.ResultsToCompareTo).SingleOrDefault
+            Dim counterpart = bk.Value.ResultsToCompareTo.SingleOrDefault
             If counterpart IsNot Nothing Then
                 If counterpart.OriginalResult.HasValue Then
-                    Dim correction = CalculateSeriousErrorCorrection(counterpart.BoardKey, counterpart, BoardResults.Values)
-                    counterpart.ImpCorrection = correction
+                    counterpart.ImpCorrection = CalculateSeriousErrorCorrection(counterpart.BoardKey, counterpart, BoardResults.Values)
                 End If
             End If
         Next
@@ -72,7 +70,7 @@ Public Class TeamIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultBa
             br.SetScoreMethod(SingleScoreMethod.TeamImp)
             ' Reset to zero because the fractional loop below accumulates into CalculatedImps.
             br.CalculatedImps = Decimal.Zero
-            Dim counterpart = (From r In br.ResultsToCompareTo).SingleOrDefault
+            Dim counterpart = br.ResultsToCompareTo.SingleOrDefault
             If counterpart IsNot Nothing Then
                 ' MP (not bam)
                 'MP's can be served as preset scores == average, minus or plus.
@@ -124,9 +122,9 @@ Public Class TeamIMPCalculatorBase(Of TContestant, TBoardResult As BoardResultBa
                     ' On a skipped round CalculatedImps still holds the computed value, but
                     ' only the two corrections count toward TotalImps.
                     If br.Status = BoardResultStatus.RoundSkipped OrElse counterpart.Status = BoardResultStatus.RoundSkipped Then
-                        br.TotalImps = br.ImpCorrection + CType(counterpart, IBoardResult(Of TContestant)).ImpCorrection
+                        br.TotalImps = br.ImpCorrection + counterpart.ImpCorrection
                     Else
-                        br.TotalImps = br.CalculatedImps + br.ImpCorrection + CType(counterpart, IBoardResult(Of TContestant)).ImpCorrection
+                        br.TotalImps = br.CalculatedImps + br.ImpCorrection + counterpart.ImpCorrection
                     End If
                 End If
                 ' The counterpart receives the same CalculatedImps and TotalImps as br, with

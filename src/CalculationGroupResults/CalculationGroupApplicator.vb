@@ -58,20 +58,15 @@ Namespace CalculationGroupResults
         ''' </summary>
         Public Overrides Sub ApplyAverageMinusAndPlus()
             For Each kvp As KeyValuePair(Of TParticipant, MatchResultCollection(Of TParticipant)) In MyBase.ResultsByParticipant
-                Dim results As MatchResultCollection(Of TParticipant) = CType(kvp.Value, MatchResultCollection(Of TParticipant))
+                Dim results As MatchResultCollection(Of TParticipant) = kvp.Value
                 For Each m As IMatchScore(Of TParticipant) In results
-                    If Not m.HasSpecialScore() Then
-                    Else
+                    If m.HasSpecialScore() Then
                         If m.SpecialScore = Interfaces.BoardResultStatus.AvPlus
                             m.SetSpecialScore(interfaces.BoardResultStatus.AvPlus,averagePlus)
-                        Else
-                            if m.SpecialScore = interfaces.BoardResultStatus.AVMIN
-                                m.SetSpecialScore(interfaces.BoardResultStatus.AVMIN, averageMinus)
-                            Else
-                                If m.SpecialScore = interfaces.BoardResultStatus.AVG 
-                                    m.SetSpecialScore(interfaces.BoardResultStatus.Avg, average)
-                                End If
-                            End If
+                        ElseIf m.SpecialScore = interfaces.BoardResultStatus.AVMIN
+                            m.SetSpecialScore(interfaces.BoardResultStatus.AVMIN, averageMinus)
+                        ElseIf m.SpecialScore = interfaces.BoardResultStatus.AVG 
+                            m.SetSpecialScore(interfaces.BoardResultStatus.Avg, average)
                         End If
                     End If
                 Next

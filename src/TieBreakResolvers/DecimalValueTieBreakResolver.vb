@@ -49,7 +49,7 @@ Namespace TieBreakResolvers
             Dim count As Integer = 0
             ' Sorted by current rank, then highest CompareValue first, so within a tied rank the
             ' best value is handled first.
-            Dim ranked As New List(Of Long)
+            Dim ranked As List(Of Long)
 
             'sort the top scores above
             ranked = (From r In _results

@@ -26,7 +26,6 @@ Namespace TieBreakResolvers
                 Else
                     Throw New ArgumentException("ImpsForTeam and ImpsForOpponent must be filled in TiebreakResolutionCriteria")
                 End If
-                r = Nothing
             Next
         End Sub
     End Class
