@@ -18,7 +18,7 @@ Public Class DateScoreCalculatorBase(Of TContestant)
     Dim i As Integer
 
     'Rounded enum value is 0 which rounds (un-rounds) unless explicitly specified.
-    Dim effectiveRounding = If(Me.Rounding = 0, DateScoreRounding.ToZero, Me.Rounding)
+    Dim effectiveRounding = If(Me.Rounding = DateScoreRounding.NotSet, DateScoreRounding.ToZero, Me.Rounding)
 
     Dim avg As Decimal
 

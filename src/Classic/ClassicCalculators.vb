@@ -141,11 +141,11 @@ End Class
 Public MustInherit Class ClassicMPCalculator
     Inherits MatchpointCalculatorBase(Of String, BoardResult, BoardMatchScore)
 
-    Public Sub New(Optional expectedScores As Integer = -1, Optional digitsAfterComma As Short = 1)
+    Public Sub New(Optional expectedScores As Integer = NotSet, Optional digitsAfterComma As Short = 1)
         MyBase.New(expectedScores, digitsAfterComma)
     End Sub
 
-    Public Sub New(results As IEnumerable(Of BoardResult), Optional expectedScores As Integer = -1)
+    Public Sub New(results As IEnumerable(Of BoardResult), Optional expectedScores As Integer = NotSet)
         MyBase.New(results, expectedScores)
     End Sub
 End Class

@@ -96,11 +96,11 @@ Namespace VictoryPoints
   ''' Inverse of the continuous formula: the imp difference at which a given victory point value is
   ''' reached.
   ''' </summary>
-  Private Function ConvertVPtoIMP(numberOfBoards As Integer, vps As Decimal) As Object
+  Private Function ConvertVPtoIMP(numberOfBoards As Integer, vps As Decimal) As Decimal
 
     Dim maximumWin As Decimal = CalculateMaximumWin(numberOfBoards)
 
-    Return CDec(Math.Log(1 - ((1 - 0.23606797749979D) * ((vps / _midPoint) - 1))) / Math.Log(0.23606797749979) * maximumWin)
+    Return CDec(Math.Log(1 - ((1 - r) * ((vps / _midPoint) - 1))) / Math.Log(r) * maximumWin)
 
   End Function
 
