@@ -54,9 +54,9 @@ Public Class MatchpointCalculationGroupCalculator(Of TParticipant As {BellaLin.F
                 ' Example: Top 10 and normal scores 7 and 8 give 15 / 20 = 0.75, so each AvgPlus
                 ' result becomes 7.5 points.
                 Dim possiblePlayedMatches As Integer = Top * validScoreResults.Count
-                ' FIXED: Use the matchscore, not the resulting number of points!
+                ' Uses the matchscore, not the resulting number of points.
                 Dim averageResult As Decimal = participantResults.SumOfNormalScores.SafeDivideBy(possiblePlayedMatches, 0D)
-                ' FIXED: Calculated with the Matchscore.
+                ' Calculated with the Matchscore.
                 Dim averagePlus As Boolean = averageResult > 0.60D
                 Dim averageMin As Boolean = averageResult < 0.40D
                 If averagePlus OrElse averageMin Then

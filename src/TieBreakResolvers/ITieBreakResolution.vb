@@ -1,5 +1,3 @@
-Imports BellaLin.Framework.Net5.Tournament
-
 Namespace TieBreakResolvers
     ''' <summary>
     ''' All possible out come for a team or pair
