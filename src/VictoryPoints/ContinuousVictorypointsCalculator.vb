@@ -34,7 +34,7 @@ Namespace VictoryPoints
 
 				'Calculate score for all [possible] Imp values
 				For i = 0 To Math.Ceiling(maximumWin)
-					victoryPoints = (1 - r ^ (i / maximumWin)) / 0.76393202250021
+					victoryPoints = (1 - r ^ (i / maximumWin)) / (1 - r)
 
 					'Initial value for vp match
 					victoryPoints = _midPoint + _midPoint * victoryPoints
